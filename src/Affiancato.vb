@@ -14,6 +14,7 @@ Public Class Affiancato : Inherits SerItem
     Dim _posizione As String
     Dim _colore As String
     Dim _linkedAffiancato As Affiancato
+    Private utility As utility
     Friend subOrdinamentoPerDisegno As Integer
     ''' <summary>
     ''' The ID is taken from the window's pool of unused IDs, so every instance, including clones,

@@ -447,7 +447,7 @@ Public Class Divisore
         End Set
     End Property
     Public Function getTipoQuota() As TipoQuota
-        Return TipoQuota.getRiferimentoFromMC(tipoQuota)
+        Return SerramentoTYPE.TipoQuota.getRiferimentoFromMC(tipoQuota)
     End Function
 
     ''' <summary>

@@ -15,7 +15,7 @@ Partial Public Class GeneratoreElementiSerramento
 
         Dim bordoInterno As Bordo = luce.getBordoInterno()
         Dim laiINF As Integer = bordoInterno.getIndiceDelLato_by_Posizione("INF")
-        Dim TrattoINF As Bordo.TrattoDiBordo_abstract = bordoInterno.getVertice(laiINF).TrattoDiBordo
+        Dim TrattoINF As Bordo.TrattoDiBordo = bordoInterno.getVertice(laiINF).TrattoDiBordo
 
         ' The bottom add-on overlaps when it is not an added element, or when it is added but
         ' its bottom stretch affects the outer border.

@@ -141,7 +141,7 @@ Partial Public Class GeneratoreElementiSerramento
         ' 1500).
         Dim Pc As myPoint = New myPoint((P2.punto.X + P3.punto.X) / 2, P2.punto.Y)
 
-        If tipoArco = tipoArcoENUM.arcoRegolare Then
+        If tipoArco = tipoArcoENUM.Regolare Then
             ' A centre at Pc and a start at P2 give radius L/2, and P3 lies opposite P2. With L =
             ' 1000 the arc rises 500 above the springing line.
             tdb1.setBordoArcoRegolare_by_CentroEPunto(P2.punto, Pc, utility.DirezioneDiPercorrenzaENUM.SensoOrario)

@@ -106,7 +106,7 @@ Partial Public Class GeneratoreElementiSerramento
                 Select Case ris
                     ' No applicable optimization keeps the nominal-pass elements, even though the
                     ' method has already been switched to optimized measures.
-                    Case OttimizzatoreMisure_Base.OttimizzazioneResult.NessunApplicabile
+                    Case OttimizzatoreMisure_Base.OttimizzazioneResult.OttimizzazioneNonNecessaria
                     Case OttimizzatoreMisure_Base.OttimizzazioneResult.OttimizzazioneEseguita
                         'effettua di nuovo il calcolo del serramento passando le misure ottimizzate
                         generaElementiPerSerramento_()

@@ -185,7 +185,7 @@ Public Class GestoreImmagineSerramento
             Dim luceSel As Luce = DirectCast(LastItemSelezionato, Luce)
             ' Only a luce with no filling moves on to the outer layer: to its panel if there is
             ' one, otherwise to the luce of the outer layer.
-            If luceSel.getTipoRiempimento = TipoRiempimento.Nessuno Then
+            If luceSel.getTipoRiempimento = Luce.TipoRiempimentoENUM.Vuota Then
                 Dim telaioLuce As Telaio = luceSel.getParentTelaio
                 If Not utility.IsNothing(telaioLuce) AndAlso Not utility.IsNothing(telaioLuce.getLuceStratoEsterno) Then
                     Dim pann As Pannello = telaioLuce.getLuceStratoEsterno.getPannello

@@ -18,10 +18,10 @@ Public Interface IDataManager
     ''' The INT and DEC setters accept Nothing. The STR setter takes an expression rather than a
     ''' value.
     ''' </summary>
-    Sub setSerValoreINT(ByVal propertyName As String, ByVal val As Integer?, ByVal propertyErrorMessage As String)
-    Sub setSerValoreDEC(ByVal propertyName As String, ByVal val As Decimal?, ByVal propertyErrorMessage As String)
-    Sub setSerValoreSTR(ByVal propertyName As String, ByVal propertyExpression As String, ByVal propertyErrorMessage As String)
-    Sub setPropertyValue_OttimizzatoAutocalcolatoDEC_SenzaAlterareExpression(ByVal propertyName As String, ByVal propertyValue As Decimal?, ByVal propertyErrorMessage As String)
+    Sub setSerValoreINT(ByVal propertyName As String, ByVal val As Integer?, Optional ByVal propertyErrorMessage As String = Nothing)
+    Sub setSerValoreDEC(ByVal propertyName As String, ByVal val As Decimal?, Optional ByVal propertyErrorMessage As String = Nothing)
+    Sub setSerValoreSTR(ByVal propertyName As String, ByVal propertyExpression As String, Optional ByVal propertyErrorMessage As String = Nothing)
+    Sub setPropertyValue_OttimizzatoAutocalcolatoDEC_SenzaAlterareExpression(ByVal propertyName As String, ByVal propertyValue As Decimal?, Optional ByVal propertyErrorMessage As String = Nothing)
 
     ''' <summary>
     ''' Only the NullableOf getters can return Nothing. The plain Integer and Decimal forms always

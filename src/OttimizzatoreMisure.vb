@@ -392,7 +392,7 @@ Class OttimizzatoreMisure
         End If
 
 
-        If luce.getTipoRiempimento() = Luce.TipoRiempimentoENUM.Vuoto Then
+        If luce.getTipoRiempimento() = Luce.TipoRiempimentoENUM.Vuota Then
             'Deve gestire solo con quote assolute
             Dim Item As New ItemDaOttimizzare
             ' A placeholder with no model item; it becomes a free-height element that only

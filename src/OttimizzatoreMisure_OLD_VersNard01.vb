@@ -475,7 +475,7 @@ Friend Class OttimizzatoreMisure_OLD_VersNard01
 
 
         ' Glass adds an item without a serItem, a free-height space.
-        If luceCorr.getTipoRiempimento = Luce.TipoRiempimentoENUM.Vetro Then
+        If luceCorr.getTipoRiempimento = Luce.TipoRiempimentoENUM.Vuota Then
             'inserisco spazio vetro
             Dim oITem = New ItemDaOttimizzare()
             itemsWithInfo.itemsOggettoDiOttimizzazione.Add(oITem)
@@ -525,7 +525,7 @@ Friend Class OttimizzatoreMisure_OLD_VersNard01
         Dim currentDiv As Divisore = luceCorr.listaDivisori(0)
 
         'verifico se si tratta di divisore di tipo "traversante" o con subluce SX e DX affiancate
-        If currentDiv.getTipoDivisore() = Divisore.tipoDivisoreENUM.TraversoInVerticale Then
+        If currentDiv.getTipoDivisore() = Divisore.tipoDivisoreENUM.Montante Then
             ' Only the left light is listed. The parent is recorded so
             ' riassegnaQuoteComeDaOttimizzazione can copy the result to the other sub-lights.
             popolaListaMisureDaOttimizzare_x_Luce(currentDiv.getLuceSx, itemsWithInfo)

@@ -111,7 +111,7 @@ Friend Class OttimizzatoreMisure_PrimaVersione_x_Zenterio
         'verifica il tipo di riempimento come criterio base per la ricerca di misure base 
         ' da ottimizzare
         '
-        If luce.getTipoRiempimento = Luce.TipoRiempimentoENUM.TraversoUnico Then
+        If luce.getTipoRiempimento = Luce.TipoRiempimentoENUM.Vuota Then
             'nessuna misura da ottimizzare, poichè si tratta di un traverso unico senza quote specifiche,
             'in quanto funge semplicemente da distanziale tra gli zoccoli superiori ed inferiori
             Dim item As New ItemDaOttimizzare

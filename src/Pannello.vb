@@ -1355,7 +1355,7 @@ Public Class Pannello
     Public Overrides Function getColore() As String
         'se sono in fase di ottimizzazione e mi gira il flap colore non valido rosa :| 
         ' lascio il flasg colore verde su ottimizzata e rosso su non ottimizzata, tanto a regime il getmacrocomando non li mette in altri codici
-        If getSerramento.isNecessariaPostOttimizzazione AndAlso statoPostOttimizzazione <> StatoPostOttimizzazioneENUM.datoIndipendente AndAlso statoPostOttimizzazione <> StatoPostOttimizzazioneENUM.ottimizzazioneEffettuata Then
+        If getSerramento.isNecessariaPostOttimizzazione AndAlso statoPostOttimizzazione <> StatoPostOttimizzazioneENUM.ottimizzazioneNonRichiesta AndAlso statoPostOttimizzazione <> StatoPostOttimizzazioneENUM.ottimizzazioneEffettuata Then
             ' This marker colour is tested before the link, so linked panels show it too. It
             ' applies while post-optimisation is pending and the panel is neither independent nor
             ' already optimised.
@@ -1399,7 +1399,7 @@ Public Class Pannello
     Public Overrides Function getInfo() As String
         Dim info As String
         If getSerramento.isNecessariaPostOttimizzazione Then
-            If statoPostOttimizzazione = StatoPostOttimizzazioneENUM.datoIndipendente _
+            If statoPostOttimizzazione = StatoPostOttimizzazioneENUM.ottimizzazioneNonRichiesta _
             OrElse statoPostOttimizzazione = StatoPostOttimizzazioneENUM.ottimizzazioneEffettuata Then
                 info = "Pannello ottimizzato:"
             Else

@@ -430,3 +430,10 @@ Public Class TrasformazioneCartesiana
         Return tempPoint
     End Function
 End Class
+
+''' <summary>
+''' Angle conversions: degrees times convert_DA_GRADI_a_RADIANTI give radians.
+''' </summary>
+Public Class CalcoliSuAngoli
+    Public Const convert_DA_GRADI_a_RADIANTI As Decimal = CDec(Math.PI / 180)
+End Class

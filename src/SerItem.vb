@@ -1968,7 +1968,7 @@ VerificaGliOggetti:
         For Each serLuce As Luce In colLuci
             If serLuce.getTipoRiempimento = Luce.TipoRiempimentoENUM.Pannello Then
                 listaPannelli.Add(serLuce.getPannello)
-            ElseIf serLuce.getTipoRiempimento = Luce.TipoRiempimentoENUM.Vuoto Then
+            ElseIf serLuce.getTipoRiempimento = Luce.TipoRiempimentoENUM.Vuota Then
                 ' A light with an empty fill adds a new Pannello built with no Luce, so empty
                 ' lights still appear in the list. Lights with any other fill are left out.
                 listaPannelli.Add(New Pannello(CType(Nothing, Luce)))

@@ -30,7 +30,7 @@ Public Class DataManager_TEST
     ''' Add-or-replace, so a repeated name keeps only the last value. propertyErrorMessage is not
     ''' stored by any setter.
     ''' </summary>
-    Sub setSerValoreINT(propertyName As String, val As Integer?, propertyErrorMessage As String) Implements IDataManager.setSerValoreINT
+    Sub setSerValoreINT(propertyName As String, val As Integer?, Optional propertyErrorMessage As String = Nothing) Implements IDataManager.setSerValoreINT
 
         If (dictProperty.ContainsKey(propertyName)) Then
             dictProperty(propertyName) = val
@@ -39,7 +39,7 @@ Public Class DataManager_TEST
         End If
 
     End Sub
-    Sub setSerValoreDEC(propertyName As String, val As Decimal?, propertyErrorMessage As String) Implements IDataManager.setSerValoreDEC
+    Sub setSerValoreDEC(propertyName As String, val As Decimal?, Optional propertyErrorMessage As String = Nothing) Implements IDataManager.setSerValoreDEC
 
         If (dictProperty.ContainsKey(propertyName)) Then
             dictProperty(propertyName) = val
@@ -52,7 +52,7 @@ Public Class DataManager_TEST
     ''' The expression text is the stored value itself, so getSerExpression and getSerValoreSTR both
     ''' return it.
     ''' </summary>
-    Sub setSerValoreSTR(propertyName As String, propertyExpression As String, propertyErrorMessage As String) Implements IDataManager.setSerValoreSTR
+    Sub setSerValoreSTR(propertyName As String, propertyExpression As String, Optional propertyErrorMessage As String = Nothing) Implements IDataManager.setSerValoreSTR
 
         If (dictProperty.ContainsKey(propertyName)) Then
             dictProperty(propertyName) = propertyExpression
@@ -66,7 +66,7 @@ Public Class DataManager_TEST
     ''' Here this writes to the same slot as the other setters, so it replaces a string stored by
     ''' setSerValoreSTR.
     ''' </summary>
-    Sub setPropertyValue_OttimizzatoAutocalcolatoDEC_SenzaAlterareExpression(propertyName As String, propertyValue As Decimal?, propertyErrorMessage As String) Implements IDataManager.setPropertyValue_OttimizzatoAutocalcolatoDEC_SenzaAlterareExpression
+    Sub setPropertyValue_OttimizzatoAutocalcolatoDEC_SenzaAlterareExpression(propertyName As String, propertyValue As Decimal?, Optional propertyErrorMessage As String = Nothing) Implements IDataManager.setPropertyValue_OttimizzatoAutocalcolatoDEC_SenzaAlterareExpression
 
         If (dictProperty.ContainsKey(propertyName)) Then
             dictProperty(propertyName) = propertyValue
