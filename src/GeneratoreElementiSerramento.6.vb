@@ -41,7 +41,7 @@ Partial Public Class GeneratoreElementiSerramento
                     CampionatoreDelPuntoSuccessivo = stepGestioneSuddivisioneVerticale.CercaInterruzioneAlta
                 Else
                     nuovoBordo.addVertice(verticeInfSX)
-                    ' Needs verticeInfDX from the previous section's lower cut. That is only set
+                    ' Needs verticeInfDX from the previous section's upper cut. That is only set
                     ' when the previous section had a cut distance.
                     verticeInfSX = verticeInfDX.getClone
                     nuovoBordo.addVertice(verticeInfSX)
@@ -133,19 +133,19 @@ Partial Public Class GeneratoreElementiSerramento
                         End If
                     ElseIf CampionatoreDelPuntoSuccessivo = stepGestioneSuddivisioneVerticale.CercaInterruzioneBassa Then
                         If verticeSuccessivo_Pot.punto.X <= rifVerticeDX_Pot Then
-                            verticeInfDX = nuovoBordo.getNewVertice
+                            Dim verticeTaglioBasso As Bordo.Vertice = nuovoBordo.getNewVertice
                             ' The lower cut point keeps the segment type of the edge it lies on,
                             ' so the section's bottom edge continues with the same kind of
                             ' segment.
-                            verticeInfDX.TrattoDiBordo = verticeSuccessivo.TrattoDiBordo.getClone(verticeInfDX)
+                            verticeTaglioBasso.TrattoDiBordo = verticeSuccessivo.TrattoDiBordo.getClone(verticeTaglioBasso)
                             If verticeSuccessivo_Pot.punto.X = rifVerticeDX_Pot Then
-                                verticeInfDX.punto = verticeSuccessivo_Pot.punto
+                                verticeTaglioBasso.punto = verticeSuccessivo_Pot.punto
                             Else
-                                verticeInfDX.punto = getPuntoIntermedio_by_X(verticeSuccessivo.punto, verticeSuccessivo_Pot.punto, rifVerticeDX_Pot)
-                                verticeInfDX.TrattoDiBordo.setRiferimentiDelBordo(verticeSuccessivo.TrattoDiBordo.getRiferimentoDelBordo)
+                                verticeTaglioBasso.punto = getPuntoIntermedio_by_X(verticeSuccessivo.punto, verticeSuccessivo_Pot.punto, rifVerticeDX_Pot)
+                                verticeTaglioBasso.TrattoDiBordo.setRiferimentiDelBordo(verticeSuccessivo.TrattoDiBordo.getRiferimentoDelBordo)
                             End If
-                            nuovoBordo.addVertice(verticeInfDX)
-                            verticeInfSX = verticeInfDX.getClone()
+                            nuovoBordo.addVertice(verticeTaglioBasso)
+                            verticeInfSX = verticeTaglioBasso.getClone()
                             CampionatoreDelPuntoSuccessivo = stepGestioneSuddivisioneVerticale.CercaPuntoDiChiusuraDellaNuovaSuddivisione
                         End If
                     ElseIf CampionatoreDelPuntoSuccessivo = stepGestioneSuddivisioneVerticale.CercaPuntoDiChiusuraDellaNuovaSuddivisione Then

@@ -140,11 +140,7 @@ Public Class GestorePWApp
         End If
 
         For Each art As JSData_x_PWA.JSArticolo In JSCat.JSArticoli
-            If Not String.IsNullOrEmpty(ArticoloCodice) Then
-                If ArticoloCodice = art.JSCodice Then
-
-                End If
-            End If
+            If Not String.IsNullOrEmpty(ArticoloCodice) AndAlso ArticoloCodice <> art.JSCodice Then Continue For
 
             For Each mod_art As JSData_x_PWA.JSModelloART In art.JSModelli
                 Dim row As New JSRowModelloArt
@@ -404,7 +400,7 @@ Public Class GestorePWApp
     End Sub
 
     Public Shared Function GetPropertyDesc(propName As String, propVal As String) As String
-        Dim JSTR As JSData_x_PWA.JSTableRow = GetPropertyRow(propName)
+        Dim JSTR As JSData_x_PWA.JSTableRow = GetPropertyRow(propName, propVal)
 
         If utility.IsNothing(JSTR) Then
             Return propVal

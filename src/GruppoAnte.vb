@@ -1286,20 +1286,20 @@ Public Class GruppoAnte
         If String.IsNullOrEmpty(valoreLatoManigliaSeNonStandard) Then
             'il lato maniglia è standard è determinato dal settore di apertura
 
-            If IsNothing(getModoApertura_by_AntaIndex(anta.getAntaIndex)) Then
+            If IsNothing(anta.getModoApertura()) Then
                 Return Nothing
             End If
 
             'Abbiamo definito il modo di apertura (battente, vasistas, pivotante, traslante
             'Determnaiamo il Lato maniglia
-            ris = getModoApertura_by_AntaIndex(anta.getAntaIndex).LatoManiglia
+            ris = anta.getModoApertura().LatoManiglia
             Return ris
         End If
 
         'abbiamo un'eccezzione
         If valoreLatoManigliaSeNonStandard.Contains("-") Then Return Nothing
 
-        If IsNothing(getModoApertura_by_AntaIndex(anta.getAntaIndex()).LatoManiglia) Then
+        If IsNothing(anta.getModoApertura().LatoManiglia) Then
             Return Nothing
         Else
             ris = SerramentoTYPE.LatoManiglia.getLatoManiglia_by_Codice(valoreLatoManigliaSeNonStandard)
@@ -1720,7 +1720,7 @@ Public Class GruppoAnte
         latoManiglia_SeNonStandard = valoreMC
     End Sub
     Friend Sub applicaMC_setAperturaAnte(valoreMC As String)
-        sistemaApertura = valoreMC
+        aperturaAnte = valoreMC
     End Sub
     Friend Sub applicaMC_setAnteOmogenee(valoreMC As String)
         OpzioneAnteOmogenee = valoreMC

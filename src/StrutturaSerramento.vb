@@ -3,7 +3,7 @@ Public Class StrutturaSerramento
 
 #Region "DataManager PROPERTY's mapping"
     Const SER_ID = "PR_ID"
-    Const SER_COMPOSIZIONE_SN = "PR_COMPOSIZIONE_SN"""
+    Const SER_COMPOSIZIONE_SN = "PR_COMPOSIZIONE_SN"
     Const SER_POSIZIONE_X = "PR_POSIZIONE_X"
     Const SER_POSIZIONE_Y = "PR_POSIZIONE_Y"
     Const SER_TIPO = "PR_TIPO"
@@ -140,10 +140,10 @@ Public Class StrutturaSerramento
 
     Friend Property COMPOSIZIONE_SN As String
         Get
-            Return Me.getDataManager().getSerValoreINT(Me.getDMPropertyName(SER_COMPOSIZIONE_SN))
+            Return Me.getDataManager().getSerValoreSTR(Me.getDMPropertyName(SER_COMPOSIZIONE_SN))
         End Get
         Set(ByVal value As String)
-            _gestore.getDataManager().setSerValoreINT(getDMPropertyName(SER_COMPOSIZIONE_SN), value)
+            _gestore.getDataManager().setSerValoreSTR(getDMPropertyName(SER_COMPOSIZIONE_SN), value)
         End Set
     End Property
     Friend Property POSIZIONE_X As Integer
@@ -501,7 +501,7 @@ Public Class StrutturaSerramento
                     ' without a real frame. Otherwise they throw.
                     If ID.StartsWith("getAnta(".ToUpper()) Then
                         If Me._telaio.tipoTelaio = SerramentoTYPE.TipoTelaio.Telaio_No_Telaio Then
-                            Me.applicaMC_getAntaN(mc2)
+                            Me.applicaMC_getAntaN(mc)
                             Exit Sub
                         Else
                             Throw New Exception("Impossibile interpretare questa parte di comando." + vbCrLf + "Impossibile riconoscere l'identificativo: " + vbCrLf + mc.getComandoCompleto)
@@ -599,8 +599,8 @@ Public Class StrutturaSerramento
 
         If Not String.IsNullOrEmpty(Me.COMPOSIZIONE_SN) Then
             t = Me.getID() & ".COMPOSIZIONE_SN=" & Me.COMPOSIZIONE_SN
+            mc.addMC(t)
         End If
-        mc.addMC(t)
 
         If Me.POSIZIONE_X <> 0 Then
             t = Me.getID() & ".POSIZIONE_X=" & Me.POSIZIONE_X.ToString

@@ -466,12 +466,11 @@ Public Class utility
         Dim angoloInizio As Decimal
         Dim angoloFine As Decimal
 
-        ' Is compares object identity, not coordinates. A distinct point with the same coordinates
-        ' as the vertex goes through the angle calculation.
-        If PuntoVerticeAngolo Is PuntoInizioAngolo Then
+        ' Compared by coordinates, so a clicked point on a vertex leaves both angles 0.
+        If PuntoVerticeAngolo = PuntoInizioAngolo Then
             angoloInizio = 0
 
-        ElseIf PuntoVerticeAngolo Is PuntoFineAngolo Then
+        ElseIf PuntoVerticeAngolo = PuntoFineAngolo Then
             angoloFine = 0
 
         Else
