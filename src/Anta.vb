@@ -397,8 +397,8 @@ Public Class Anta
     End Function
     Public Function HBB_DX() As Decimal
         HBB_DX = Nothing
-        If Not Utility.IsNothing(bordoCanalinaFerramenta) AndAlso bordoCanalinaFerramenta.getEstremiDeiVertici_IgnoraBordoArcuato().YMax_a_SX.HasValue Then
-            HBB_DX = bordoCanalinaFerramenta.getEstremiDeiVertici_IgnoraBordoArcuato().YMax_a_SX.Value - bordoCanalinaFerramenta.getEstremiDeiVertici_IgnoraBordoArcuato().YMin.Value
+        If Not Utility.IsNothing(bordoCanalinaFerramenta) AndAlso bordoCanalinaFerramenta.getEstremiDeiVertici_IgnoraBordoArcuato().YMax_a_DX.HasValue Then
+            HBB_DX = bordoCanalinaFerramenta.getEstremiDeiVertici_IgnoraBordoArcuato().YMax_a_DX.Value - bordoCanalinaFerramenta.getEstremiDeiVertici_IgnoraBordoArcuato().YMin.Value
         End If
     End Function
 

@@ -148,7 +148,7 @@ Public Class BridgeDDX
     End Function
 
     Friend Function getFileMAC() As String
-        Return _dataManager.evaluateExpression("DDX_GetLOG()")
+        Return _dataManager.evaluateExpression("DDX_GetMAC()")
     End Function
 
     Friend Function getFinituraInterna() As String

@@ -809,6 +809,8 @@ Public Class BridgeDDX_PowerWin_CommandGenerator
     End Sub
 
     Private Sub addDDXSections_x_LuceConMontante(TelaioDDX As Telaio_ConInfoDDX, Luce As Luce, Div As Divisore)
+        TelaioDDX.lista_Montantini.Add(Div)
+        addDDXSections_x_DivisoreVerticale(TelaioDDX, Luce, Div)
     End Sub
 
     ''' <summary>

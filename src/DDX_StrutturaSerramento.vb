@@ -90,9 +90,9 @@ Public Class DDX_StrutturaSerramento
 
                     'l'ID giusto per trovare il montante x merge tronchetto è il nome tronchetto.ID runq il quello del tronchetto è il ruolo. 
                     getElemento_ByDdxID(NodoPrinc.nomeDaDDX & "_" & IDTronchetto).listaElementi.Add(NodoSub)
-                    _StrutturaSer.Remove(NodoSub)
                 End If
             Next
+            NodoPrinc.listaElementi.RemoveAll(Function(e) e.nomeDaDDX.StartsWith("T_"))
         Next
     End Sub
 

@@ -782,7 +782,7 @@ Public Class SerramentoTYPE
         End Operator
 
         Public Shared Operator <>(rif1 As TipoQuota, rif2 As TipoQuota) As Boolean
-            Return rif1.codice <> rif2.codice
+            Return Not rif1 = rif2
         End Operator
 
     End Class

@@ -1885,7 +1885,7 @@ Public Class StrutturaSerramento
         If Aa < Decimal.Zero Then
             Return -999
         End If
-        Dim LuceAnta = Me.getLuce1DelTelaioPrincipale.getGruppoAnte
+        Dim LuceAnta = Me.getLuce1().getGruppoAnte
         If utility.IsNothing(LuceAnta) Then
             Return -999
         ElseIf Not LuceAnta.HasGestioneNodiVerticali Then
