@@ -1,5 +1,3 @@
-Imports Xunit
-
 <Collection("GestorePWApp")>
 Public Class BuildTests
 

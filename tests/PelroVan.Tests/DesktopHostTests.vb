@@ -1,6 +1,3 @@
-Imports Xunit
-Imports Newtonsoft.Json.Linq
-
 ''' <summary>The desktop host's jobs (D1-D9): GestoreStrutturaSerramento with the host's data service and the DDX bridge.</summary>
 <Collection("GestorePWApp")>
 Public Class DesktopHostTests

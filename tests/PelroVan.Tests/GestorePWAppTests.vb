@@ -1,6 +1,3 @@
-Imports Xunit
-Imports Newtonsoft.Json.Linq
-
 ''' <summary>The web front end's jobs (W1-W10) through the Shared façade GestorePWApp.</summary>
 <Collection("GestorePWApp")>
 Public Class GestorePWAppTests

@@ -1,5 +1,3 @@
-Imports Newtonsoft.Json.Linq
-
 ''' <summary>Reads the points of a PIM's drawing commands, element by element.</summary>
 Public Module Pim
 
