@@ -36,6 +36,11 @@ Module Program
             Dim ser As StrutturaSerramento = gestore.getStrutturaSerramento()
             Stampa("Struttura del host", gestore.getMC_from_Struttura())
             Stampa("Selezione del host", gestore.GetPIMSerramento(New List(Of String), CLICK_X, CLICK_Y).ItemSelezionato_ID)
+            Dim gruppo As GruppoAnte = ser.getLuce1().getGruppoAnte()
+            If gruppo IsNot Nothing Then
+                Dim zoccolo As Affiancato = gruppo.getAnta(1).getTelaio().getAffiancato_by_Pos("INF")
+                Stampa("Sezione ottimizzata", zoccolo.getID() & " = " & zoccolo.getSezione() & " (" & gestore.getDataManager().getSerExpression(zoccolo.getDMPropertyName("PR_SEZIONE")) & ")")
+            End If
             Dim generatore As New BridgeDDX_PowerWin_CommandGenerator()
             Dim ddx = generatore.getDDXCommands_x_PowerWinAPI(ser, "POS1", 1)
             Stampa("Comandi DDX", ddx.CommandString)
