@@ -853,8 +853,8 @@ Public Class BridgeDDX_PowerWin_CommandGenerator
 
     ''' <summary>
     ''' One bar in total gives a single bar, and bars in both directions give a grid. Other
-    ''' combinations, such as two verticals only, write nothing. Any exception here is swallowed, so
-    ''' the bars are then missing without an error.
+    ''' combinations, such as two verticals only, write nothing. Any exception here stops
+    ''' generation with an error.
     ''' </summary>
     Private Sub addDDXSections_x_InglesineDelTelaio(TelaioDDX As Telaio_ConInfoDDX, Luce As Luce)
         Try
@@ -867,6 +867,7 @@ Public Class BridgeDDX_PowerWin_CommandGenerator
                 addDDXSection_x_InglesineMultiple_DelTelaio(TelaioDDX, Luce)
             End If
         Catch ex As Exception
+            Throw New Exception("Errore durante la definizione dei comandi per le inglesine:" & vbCrLf & ex.Message)
         End Try
     End Sub
 
