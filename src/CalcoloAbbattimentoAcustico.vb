@@ -171,6 +171,7 @@ Public Class CalcoloAbbattimentoAcustico
         ' reaches valoreIGU is taken. For the FC3 Rw table, valoreIGU 31 selects the row for 32,
         ' giving 34.
         Dim i As Integer = lista.FindIndex(Function(x) valoreIGU <= Decimal.Parse(x("IGUNominale").ToString))
+        If i < 0 Then i = lista.Count - 1
         If i >= 0 Then
             'row selezionata valoreIGU <= selected row IGUNominale
 
@@ -182,6 +183,8 @@ Public Class CalcoloAbbattimentoAcustico
                 Dim j As Integer = lista.FindLastIndex(Function(x) numGuarnizioni >= Decimal.Parse(x("NumGuarnizioni").ToString))
                 If j >= 0 Then
                     Return CDec(lista(j)("Valore"))
+                Else
+                    Throw New ArgumentOutOfRangeException("numGuarnizioni")
                 End If
             End If
         End If

@@ -173,6 +173,9 @@ Public Class DesktopHostTests
     Public Sub D9_AcousticInsulationFromClassSealsAndGlass()
         Assert.Equal("35 (-1; -4)", Host(Settings, OneSash).getStrutturaSerramento().getLuce1().getAbbattimentoAcustico())
         Assert.Equal("NDP", Host(Settings.Replace("&VET1.PR_IGU_RW=34", ""), OneSash).getStrutturaSerramento().getLuce1().getAbbattimentoAcustico())
+        ' Glass above the table's top row still needs that row's seals: with one seal it gets the
+        ' best row one seal reaches.
+        Assert.Equal("35 (-1; -4)", Host(Settings.Replace("GUARNIZIONI=2", "GUARNIZIONI=1").Replace("IGU_RW=34", "IGU_RW=42"), OneSash).getStrutturaSerramento().getLuce1().getAbbattimentoAcustico())
 
         ' A sliding window is FC2 whatever its class; 3 m² lowers C and Ctr by 1.
         Dim scorrevole = CalcoloAbbattimentoAcustico.GetValore(CalcoloAbbattimentoAcustico.TipoAperturaSerramento.FinestraScorrevole,
