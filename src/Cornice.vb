@@ -292,9 +292,21 @@ Public Class Cornice
    Else
     Return SerramentoTYPE.TipoGiunzioneBasePerCalcoli.BordoEsterno
    End If
+  ElseIf tipoGiunzioneDaValutare = SerramentoTYPE.TipoGiunzione.TenoneOrizzontale Then
+   If bIsElementoVerticale Then
+    Return SerramentoTYPE.TipoGiunzioneBasePerCalcoli.IncastroControprofilo
+   Else
+    Return SerramentoTYPE.TipoGiunzioneBasePerCalcoli.BordoEsterno
+   End If
+  ElseIf tipoGiunzioneDaValutare = SerramentoTYPE.TipoGiunzione.TenoneVerticale Then
+   If bIsElementoVerticale Then
+    Return SerramentoTYPE.TipoGiunzioneBasePerCalcoli.BordoEsterno
+   Else
+    Return SerramentoTYPE.TipoGiunzioneBasePerCalcoli.IncastroControprofilo
+   End If
   Else
-   ' Only BordoEsterno, Diagonale, Incastro, Verticale and Orizzontale are mapped. Any other
-   ' value, including the Tenone types, throws here.
+   ' Only BordoEsterno, Diagonale, Incastro, Verticale, Orizzontale and the Tenone types are
+   ' mapped. Any other value throws here.
    Throw New Exception("Valore non previsto per TipoGiunzione!")
   End If
 
