@@ -128,7 +128,7 @@ Public Class Divisore
         ' that checks _linkedDivisore (type, reference, quota type, distance, section, thickness,
         ' colour) returns the original's value. Values written on the clone go into its own
         ' storage and are not seen while the link is set. pTipoDivisore is left at its default,
-        ' and getComandiDDX reads that field directly.
+        ' and getComandiDDX reads the type through getTipoDivisore.
         nuovoDivisore._linkedDivisore = Me 'Il clone di un divisore ha come linked Divisore se stesso
 
         Return nuovoDivisore
@@ -742,7 +742,7 @@ Public Class Divisore
 
     End Function
     ''' <summary>
-    ''' Builds the export commands from the own type field, not the linked one. Montante gives
+    ''' Builds the export commands from getTipoDivisore, which follows the link. Montante gives
     ''' TYPE=1 with SX as REF=0 and DX as REF=1. Traverso gives TYPE=0 with INF as REF=0 and SUP as
     ''' REF=1. Any other reference code throws.
     ''' </summary>
@@ -763,7 +763,7 @@ Public Class Divisore
 
         Dim c As String
         'Tipo divisore
-        Select Case Me.pTipoDivisore
+        Select Case Me.getTipoDivisore
             Case tipoDivisoreENUM.Montante
                 c = comandoParziale & "TYPE=1" : CDDX_completa.addCDDX(c)
 
@@ -798,14 +798,13 @@ Public Class Divisore
         c = comandoParziale & "NBR=1" : CDDX_completa.addCDDX(c) 'cancella le ante inferiori
 
         'U.M.
-        Select Case unitaMisura
+        Select Case unitaMisura.Trim.ToLower
             ' "mm" means an absolute distance and "%" a relative one.
             Case "mm"
-                c = comandoParziale & "ABS=1"
+                c = comandoParziale & "ABS=1" : CDDX_completa.addCDDX(c)
             Case "%"
-                c = comandoParziale & "ABS=0"
+                c = comandoParziale & "ABS=0" : CDDX_completa.addCDDX(c)
         End Select
-        CDDX_completa.addCDDX(c)
 
         'Distanza
         If Not Me.getDistanza_Riferimento_Quota = Nothing Then
