@@ -61,11 +61,12 @@ Public Class DivisoreConOpzioniSpeciali
             Exit Sub
         End If
         Dim pesiVerticali As String = ""
+        Dim primoVerticale As Boolean = True
         For Each pesoVerticale In ListaPesi
-            ' The separator is added only once the text is non-empty, so leading blank items
-            ' vanish: "", "2" gives "2". Later blanks leave empty segments that read back as
-            ' "1": "2", "" gives "2:".
-            If Not String.IsNullOrEmpty(pesiVerticali) Then pesiVerticali &= ":"
+            ' The separator is added before every item but the first, so blank items leave
+            ' empty segments that read back as "1": "", "2" gives ":2" and "2", "" gives "2:".
+            If Not primoVerticale Then pesiVerticali &= ":"
+            primoVerticale = False
             pesiVerticali &= pesoVerticale.Trim
         Next
         setPesiDivisioneVerticale(pesiVerticali)
@@ -76,8 +77,10 @@ Public Class DivisoreConOpzioniSpeciali
             Exit Sub
         End If
         Dim pesiOrizzontali As String = ""
+        Dim primoOrizzontale As Boolean = True
         For Each pesoOrizzontale In ListaPesi
-            If Not String.IsNullOrEmpty(pesiOrizzontali) Then pesiOrizzontali &= ":"
+            If Not primoOrizzontale Then pesiOrizzontali &= ":"
+            primoOrizzontale = False
             pesiOrizzontali &= pesoOrizzontale.Trim
         Next
         setPesiDivisioneOrizzontale(pesiOrizzontali)
