@@ -704,8 +704,8 @@ Public Class Elemento
             dc.ForeColor = ForeColor
             dc.ArrowCap_Width = fontSize / 1.5
 
-            addPointToArray(dc.Points, Me.points(0).GetDrawingPointF())
-            addPointToArray(dc.Points, Me.points(1).GetDrawingPointF())
+            addPointToArray(dc.Points, gc.getImagePointF(Me.points(0)))
+            addPointToArray(dc.Points, gc.getImagePointF(Me.points(1)))
 
             'riquadro nome della quota
             dc = New DrawCmd()
@@ -1062,6 +1062,7 @@ Public Class Elemento
                 End If
 
                 angoloCorrente = angoloInizio
+                angoloFine = angoloInizio + angoloApertura
                 Dim Desr As Decimal = getRaggioReale()
 
                 ' Samples every 2.25° and stops once the angle passes angoloFine. From 0° to 90°
