@@ -429,7 +429,7 @@ Partial Public Class GeneratoreElementiSerramento
 
         Dim affiancatoCorrente As Affiancato
 
-        For i As Integer = 0 To luceTelaioStandard.getBordoEsterno.getNumeroDiVertici
+        For i As Integer = 0 To luceTelaioStandard.getBordoEsterno.getNumeroDiVertici - 1
             ' The Integer index becomes its string form, for example 2 gives "2", which is used as
             ' the position and in the name.
             Dim posAffiancato As String = i
@@ -565,7 +565,7 @@ Partial Public Class GeneratoreElementiSerramento
         V1_OUT = elementoArco.bordo.getNewVertice
         V1_OUT.punto = New myPoint
         TDB_1_OUT = TDB_iD.getClone(V1_OUT)
-        TDB_1_OUT.setBordoArcoRegolare_by_CentroEPunto(TDB_iD.puntoInizioReale, TDB_iD.puntoCentroReale, TDB_iD.direzioneDiPercorrenza)
+        TDB_1_OUT.setBordoArcoRegolare_by_CentroEPunto(elementoDrawArco.puntoInizioReale, TDB_iD.puntoCentroReale, elementoDrawArco.direzioneDiPercorrenza)
         V1_OUT.TrattoDiBordo = TDB_1_OUT
 
         V1_OUT.punto.X = elementoDrawArco.puntoInizioReale.X
@@ -700,10 +700,7 @@ Partial Public Class GeneratoreElementiSerramento
             elementoBordoSerramento.bDisegnaSoloSeElementoEvidenziato = True
 
 
-            SerItemElaborato.listaElementiPerIlDisegno.Add(elementoBordoSerramento)
-
-            commandPoligon = New Elemento.commandDrawPolygon(elementoAffiancato)
-            elementoAffiancato.addDrawCommand(commandPoligon)
+            commandPoligon = New Elemento.commandDrawPolygon(elementoBordoSerramento)
             ' Needs at least four vertices on the member's outer border. Only the first four are
             ' used.
             commandPoligon.points.Add(SerItemElaborato.getBordoEsterno().getVertice(0).punto.GetClone)
