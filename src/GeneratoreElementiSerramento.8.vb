@@ -378,7 +378,7 @@ Partial Public Class GeneratoreElementiSerramento
         Dim HPrimoElemento As Decimal = pannello.getHDellaPrimaStecca(passoStecche)
         If HPrimoElemento < 0 Then HPrimoElemento = passoStecche
 
-        If Numero Is Nothing OrElse Numero = 0 Then Numero = CInt(pannello.getHMAX() / passoStecche)
+        If (Numero Is Nothing OrElse Numero = 0) AndAlso passoStecche.Value <> 0 Then Numero = CInt(pannello.getHMAX() / passoStecche)
 
         Dim el As New Elemento
         el.Descrizione = "Stecche Fisse"
