@@ -168,7 +168,7 @@ Partial Public Class GeneratoreElementiSerramento
         ris.puntoEsternoProlungamentoElementoEntrante.Y = puntoDiIntersezioneOriginale.Y + dYInterna
 
         '------------------calcolo il punto di intersezione col prolungamento del tratto uscente
-        distanza = Math.Abs(cornice.getSezioneDelLato(giunzioneIndex) / Math.Sin(thetaUscente - Math.PI + thetaEntrante))
+        distanza = Math.Abs(cornice.getSezioneDelLato(giunzioneIndex) / Math.Sin(thetaUscente - Math.PI - thetaEntrante))
         dXInterna = distanza * Math.Cos(thetaEntrante)
         dYInterna = distanza * Math.Sin(thetaEntrante)
 
@@ -780,6 +780,7 @@ Public Class GestoreCoordinateSER
         ris.P0bitmap = New Point(P0bitmap.X, P0bitmap.Y)
 
         ris.fattoreScala = Me.fattoreScala
+        ris.OptDisattivaConversioni = Me.OptDisattivaConversioni
 
         ris.Width = Me.Width
         ris.High = Me.High
