@@ -13,9 +13,10 @@ Public Class GestSerParametri
                     ' CDec parses the returned string with the current culture.
                     _TolleranzaPerVerificaLatoInclinato = CDec(dataManager.getSysParam_Deprecato("GestSerramenti-TolleranzaPerVerificaLatoInclinato"))
                 Catch ex As Exception
-                    ' A failed read caches 0. That is not Nothing, so every later call returns 0
-                    ' without asking the service again.
-                    _TolleranzaPerVerificaLatoInclinato = 0
+                    ' A failed read leaves the cache Nothing and gives 10, so the next call
+                    ' asks the service again.
+                    _TolleranzaPerVerificaLatoInclinato = Nothing
+                    Return 10
                 End Try
             End If
             Return _TolleranzaPerVerificaLatoInclinato
