@@ -815,6 +815,10 @@ Public Class GestoreImmagineSerramento
                     'rotazione sempre zero e giustificazione C (x ora)
                     utility.addPointToArray(d.Points, P)
 
+                    Dim pimElementNome As New ProductInformationModeling.PIMElement
+                    pimElementNome.DrawingCommands.Add(d)
+                    _PIM.PIMElements.Add(pimElementNome)
+
                 Catch ex As Exception
                     Throw ex
                 End Try

@@ -46,6 +46,9 @@ Public Class DesktopHostTests
         Dim disegno = gestore.GetPIMSerramento(New List(Of String), 500, 700)
         Assert.Equal("VET1", disegno.ItemSelezionato_ID)
         Assert.Equal(1000.0F, Pim.Points(Newtonsoft.Json.JsonConvert.SerializeObject(disegno), "TELAIO1__MNT_DX").Max(Function(p) p.X))
+
+        Dim nomi = JObject.Parse(Newtonsoft.Json.JsonConvert.SerializeObject(Host(Settings & vbLf & "&LUCE1.PR_NOME=Soggiorno", Frame).GetPIMSerramento(New List(Of String))))
+        Assert.Contains("Soggiorno", nomi("PIMElements").SelectMany(Function(e) e("DrawCmds")).Select(Function(d) d.Value(Of String)("Text")))
     End Sub
 
     <Fact>
