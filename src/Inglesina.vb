@@ -131,9 +131,9 @@ Public Class Inglesina
     ''' </summary>
     Public ReadOnly Property sommaPesiRipartizioneRighe As Decimal
         Get
-            Dim somma As Integer = 0
+            Dim somma As Decimal = 0
             For Each item In pesiRipartizioneRighe
-                Dim peso As Integer = item
+                Dim peso As Decimal = item
                 somma = somma + peso
             Next
             Return somma
@@ -142,9 +142,9 @@ Public Class Inglesina
 
     Public ReadOnly Property sommaPesiRipartizioneColonne As Decimal
         Get
-            Dim somma As Integer = 0
+            Dim somma As Decimal = 0
             For Each item In pesiRipartizioneColonne
-                Dim peso As Integer = item
+                Dim peso As Decimal = item
                 somma = somma + peso
             Next
             Return somma
