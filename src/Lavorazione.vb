@@ -97,7 +97,7 @@ Public Class Lavorazione
 
             ElseIf sistemaRif = SISTEMA_RIF_MAICO Then
                 '...Maico...----------------------------------------------------------------------
-                If (Faccia_CodiceAnagLav.StartsWith("#BORDO")) Then
+                If (Faccia_CodiceAnagLav IsNot Nothing AndAlso Faccia_CodiceAnagLav.StartsWith("#BORDO")) Then
                     Return True
                 Else
                     Return False
@@ -105,7 +105,7 @@ Public Class Lavorazione
                 '--------------------------------------------------------------------------------
 
             Else
-                If Faccia_CodiceAnagLav.StartsWith("#BORDO") Then Return True Else Return False
+                If Faccia_CodiceAnagLav IsNot Nothing AndAlso Faccia_CodiceAnagLav.StartsWith("#BORDO") Then Return True Else Return False
             End If
 
         End Get
