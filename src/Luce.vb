@@ -332,6 +332,8 @@ Public Class Luce
                     VerificaDivisori_x_LinkedLuce()
                     VerificaSubLuci_x_LinkedLuce()
                 ElseIf _linkedLuce.listaSubLuci.Count > 0 Then
+                    gruppoAnte = Nothing
+                    _listaDivisori.Clear()
                     VerificaSubLuci_x_LinkedLuce()
                 Else
                     ' The linked luce has neither divisori nor sub-luci, so its fill can only be a
