@@ -18,6 +18,8 @@ Public Class MacroComandi
             ' Decimals use "en", so the separator is always ".". For example, 70.5D gives "70.5"
             ' whatever the server culture.
             valTxt = getString_FromDecimal_CultureEN(CType(value, Decimal))
+        ElseIf TypeOf (value) Is Double OrElse TypeOf (value) Is Single Then
+            valTxt = Convert.ToString(value, New Globalization.CultureInfo("en"))
         Else
             valTxt = value
         End If
