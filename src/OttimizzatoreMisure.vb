@@ -529,7 +529,7 @@ Class OttimizzatoreMisure
                     If itemsWithInfo.itemsOggettoDiOttimizzazione(i + 1).quotaNominale_INF Is Nothing Then
 
 
-                        itemsWithInfo.itemsOggettoDiOttimizzazione(i + 1).quotaNominale_INF = item.quotaNominale_SUP - item.sormontoDaElementoPrecedente
+                        itemsWithInfo.itemsOggettoDiOttimizzazione(i + 1).quotaNominale_INF = item.quotaNominale_SUP - itemsWithInfo.itemsOggettoDiOttimizzazione(i + 1).sormontoDaElementoPrecedente
                     End If
                 End If
 
@@ -614,7 +614,7 @@ Class OttimizzatoreMisure
                         End If
                         If div.getTipoQuota() = SerramentoTYPE.TipoQuota.Superiore Then
                             If IsAttivaOpzionePerQuoteIndicative() Then
-                                item.quotaDesiderata_SUP = item.quotaNominale_INF
+                                item.quotaDesiderata_SUP = item.quotaNominale_SUP
                             Else
                                 item.isQuotaNominale_SUP_Assoluta = True
                                 item.quotaFinale_SUP = item.quotaNominale_SUP
@@ -819,7 +819,7 @@ Class OttimizzatoreMisure
                 For Each item As ItemDaOttimizzare In listaItemsDaModificare
                     ' Clones share serItem, so the panel is matched by its ID across clone
                     ' generations.
-                    If item.serItem.getID() = pannelloDaOttimizzare.serItem.getID Then
+                    If item.serItem IsNot Nothing AndAlso item.serItem.getID() = pannelloDaOttimizzare.serItem.getID Then
                         item.numeroStecche_ConsiderandoStatoAttualeDiOttimizzazione += 1
                         Exit For
                     End If
