@@ -609,7 +609,7 @@ Friend Class OttimizzatoreMisure_OLD_VersNard01
 
                     'definisco quota inferiore iniziale elemento successivo
                     If Not itemsWithInfo.itemsOggettoDiOttimizzazione(i + 1).quotaNominale_INF.HasValue Then
-                        itemsWithInfo.itemsOggettoDiOttimizzazione(i + 1).quotaNominale_INF = oitem.quotaNominale_SUP - oitem.sormontoDaElementoPrecedente
+                        itemsWithInfo.itemsOggettoDiOttimizzazione(i + 1).quotaNominale_INF = oitem.quotaNominale_SUP - itemsWithInfo.itemsOggettoDiOttimizzazione(i + 1).sormontoDaElementoPrecedente
                     End If
 
                 End If
@@ -692,7 +692,7 @@ Friend Class OttimizzatoreMisure_OLD_VersNard01
                             If .getTipoQuota() = SerramentoTYPE.TipoQuota.Superiore Then
                                 If OttimizzatoreMisure_OLD_VersNard01.IsAttivaOpzionePerQuoteIndicative Then
                                     'Traverso ha quota superiore INDICATIVA
-                                    oITem.quotaDesiderata_SUP = oITem.quotaNominale_INF
+                                    oITem.quotaDesiderata_SUP = oITem.quotaNominale_SUP
                                 Else
                                     oITem.isQuotaNominale_SUP_Assoluta = True
                                     oITem.quotaFinale_SUP = oITem.quotaNominale_SUP  'La quota finale superiore rimarrà invariata per tale bordo
@@ -931,7 +931,7 @@ Friend Class OttimizzatoreMisure_OLD_VersNard01
                 For Each iteM As ItemDaOttimizzare In listaItemsPerSubTaskOttimizzazione
                     ' Clones are different objects, so the panel is matched through getID of its
                     ' serItem.
-                    If iteM.serItem.getID() = itemDaTogliere.serItem.getID Then
+                    If Not IsNothing(iteM.serItem) AndAlso iteM.serItem.getID() = itemDaTogliere.serItem.getID Then
                         iteM.numeroStecche_ConsiderandoStatoAttualeDiOttimizzazione += 1
                         Exit For
                     End If
@@ -1179,7 +1179,7 @@ Friend Class OttimizzatoreMisure_OLD_VersNard01
 
                 If ScostamentoTotaleNelPannello > 0 Then
                     'Caso espansione see spazio disponibile >= spazioTotalediaSpostare allora si può portare alla misura NOMIALE il pannello
-                    If itemPan.getSpazioRecuperabileConEspansioneStecche() <= ScostamentoTotaleNelPannello Then
+                    If itemPan.getSpazioRecuperabileConEspansioneStecche() < ScostamentoTotaleNelPannello Then
                         bVariazioni = True
                     End If
                 Else
