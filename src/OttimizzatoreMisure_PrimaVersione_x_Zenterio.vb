@@ -296,9 +296,9 @@ Friend Class OttimizzatoreMisure_PrimaVersione_x_Zenterio
                     'item e quello precedente
                     items(t + 1).isQuotaNominale_INF_Assoluta = True
                     ' The next item is forced to absolute INF so that it opens a new section. If
-                    ' its INF is unset, it is taken from this item's SUP less this item's own
+                    ' its INF is unset, it is taken from this item's SUP less the next item's
                     ' overlap value.
-                    If Not items(t + 1).quotaNominale_INF.HasValue Then items(t + 1).quotaNominale_INF = item.quotaNominale_SUP - item.sormontoDaElementoPrecedente
+                    If Not items(t + 1).quotaNominale_INF.HasValue Then items(t + 1).quotaNominale_INF = item.quotaNominale_SUP - items(t + 1).sormontoDaElementoPrecedente
                 End If
 
                 'effettua le ottimizzazioni con i dati 
