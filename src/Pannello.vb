@@ -641,6 +641,12 @@ Public Class Pannello
                         Throw New Exception("Impossibile calcolare il passo delle stecche: il dato non converge a un valore stabile!")
                     End If
                 End If
+                If numStecche = 1 Then
+                    ' One slat leaves no gap to spread a deviation over: pitch 0 before clamping,
+                    ' as in the direct case.
+                    setStecche_PassoOttimizzato_VerificandoMinMax(0)
+                    Return
+                End If
                 If scostamento > 0 Then
                     '.  Il valore calcolato è troppo basso: devo spandere la ripartizione 
                     '.  e quindi aumentare il passo per recuperare le ripartizioni 
@@ -1301,8 +1307,8 @@ Public Class Pannello
         '.   Il metodo resta comunque qui in quanto nel caso di versioni DDX di vetri diversi dal tipo standard, conterrà
         '.   la descrizione estesa (sul DDX e fuori)
         'descrizione Fill
-        Dim fillDescription As String = getSerramento.getGestore.getDataManager.evaluateExpression("DDX_GetFillDesc(""" & getID() & """)")
-        ' The description is looked up by this panel's own ID, even when linked.
+        Dim fillDescription As String = getSerramento.getGestore.getDataManager.evaluateExpression("DDX_GetFillDesc(""" & panID & """)")
+        ' The description is looked up by the same ID as the fill.
         If Not String.IsNullOrEmpty(fillDescription) Then
             comandoDDX = comandoParziale & "_FDES=" & fillDescription
             ComandiDDX.addCDDX(comandoDDX)
