@@ -974,12 +974,12 @@ Public MustInherit Class SerItem
 
     Public Function getParametroCostruttivo_NullableOfDEC(paramShortName As String) As Nullable(Of Decimal)
         Try
-            ' A missing data manager gives Nothing, but an exception gives 0.
+            ' A missing data manager or an exception gives Nothing.
             If IsNothing(getDataManager) Then Return Nothing
             Dim paramName As String = getDMPrameterName(paramShortName)
             Return getDataManager().getParametroCostruttivo_NullableOfDEC(ID, paramName)
         Catch ex As Exception
-            Return 0
+            Return Nothing
         End Try
     End Function
 
