@@ -58,7 +58,7 @@ Public Class SerramentoTYPE
         End Operator
 
         Public Shared Operator <>(ta1 As TipoAffiancato, ta2 As TipoAffiancato) As Boolean
-            Return ta1.codice <> ta2.codice
+            Return Not (ta1 = ta2)
         End Operator
     End Class
 
@@ -123,7 +123,7 @@ Public Class SerramentoTYPE
         End Operator
 
         Public Shared Operator <>(ttel1 As TipoTelaio, ttel2 As TipoTelaio) As Boolean
-            Return ttel1.codice <> ttel2.codice
+            Return Not (ttel1 = ttel2)
         End Operator
     End Class
 
@@ -194,7 +194,7 @@ Public Class SerramentoTYPE
         End Operator
 
         Public Shared Operator <>(lato1 As LatoManiglia, lato2 As LatoManiglia) As Boolean
-            Return lato1._codice <> lato2._codice
+            Return Not (lato1 = lato2)
         End Operator
 
 
@@ -255,7 +255,7 @@ Public Class SerramentoTYPE
         End Operator
 
         Public Shared Operator <>(lato1 As TipoDisegnoManiglia, lato2 As TipoDisegnoManiglia) As Boolean
-            Return lato1._codice <> lato2._codice
+            Return Not (lato1 = lato2)
         End Operator
 
 
@@ -545,7 +545,7 @@ Public Class SerramentoTYPE
         End Operator
 
         Public Shared Operator <>(ttel1 As TipoApertura, ttel2 As TipoApertura) As Boolean
-            Return ttel1._codice <> ttel2._codice
+            Return Not (ttel1 = ttel2)
         End Operator
     End Class
 
@@ -605,7 +605,7 @@ Public Class SerramentoTYPE
         End Operator
 
         Public Shared Operator <>(val1 As TipoGiunzioneBasePerCalcoli, val2 As TipoGiunzioneBasePerCalcoli) As Boolean
-            Return val1._codice <> val2._codice
+            Return Not (val1 = val2)
         End Operator
 
 
@@ -678,7 +678,7 @@ Public Class SerramentoTYPE
         End Operator
 
         Public Shared Operator <>(val1 As TipoGiunzione, val2 As TipoGiunzione) As Boolean
-            Return val1._codice <> val2._codice
+            Return Not (val1 = val2)
         End Operator
     End Class
 
@@ -845,7 +845,7 @@ Public Class SerramentoTYPE
         End Operator
 
         Public Shared Operator <>(val1 As TipoRiempimentoLuce, val2 As TipoRiempimentoLuce) As Boolean
-            Return val1.codice <> val2.codice
+            Return Not (val1 = val2)
         End Operator
     End Class
 
@@ -1060,7 +1060,7 @@ Public Class SerramentoTYPE
         End Operator
 
         Public Shared Operator <>(rif1 As TipoRiferimento, rif2 As TipoRiferimento) As Boolean
-            Return rif1.codice <> rif2.codice
+            Return Not (rif1 = rif2)
         End Operator
 
     End Class
@@ -1116,7 +1116,7 @@ Public Class SerramentoTYPE
         End Operator
 
         Public Shared Operator <>(tser1 As TipoSerramento, tser2 As TipoSerramento) As Boolean
-            Return tser1.codice <> tser2.codice
+            Return Not (tser1 = tser2)
         End Operator
 
     End Class
@@ -1233,7 +1233,7 @@ Public Class SerramentoTYPE
         End Operator
 
         Public Shared Operator <>(ftel1 As FormaSerramento, ftel2 As FormaSerramento) As Boolean
-            Return ftel1.codice <> ftel2.codice
+            Return Not (ftel1 = ftel2)
         End Operator
 
     End Class
@@ -1305,7 +1305,7 @@ Public Class SerramentoTYPE
         End Operator
 
         Public Shared Operator <>(tmis1 As TipoMisuraSerramento, tmis2 As TipoMisuraSerramento) As Boolean
-            Return tmis1.codice <> tmis2.codice
+            Return Not (tmis1 = tmis2)
         End Operator
     End Class
 
@@ -1380,7 +1380,7 @@ Public Class SerramentoTYPE
         End Operator
 
         Public Shared Operator <>(tmis1 As TipoSuddivisione, tmis2 As TipoSuddivisione) As Boolean
-            Return tmis1._codice <> tmis2._codice
+            Return Not (tmis1 = tmis2)
         End Operator
     End Class
 
