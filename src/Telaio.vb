@@ -269,7 +269,7 @@ Public Class Telaio
                 Else
                     Dim newGruppoAnte As GruppoAnte = objLuciSotto
                     If utility.IsNothing(newGruppoAnte.getBordo("")) = False Then
-                        If newGruppoAnte.getBordo("").getAltezza * newGruppoAnte.getBordo("").getLarghezza > thisGruppoAnte.getBordo("").getAltezza * thisGruppoAnte.getBordo("").getLarghezza Then
+                        If utility.IsNothing(thisGruppoAnte.getBordo("")) OrElse newGruppoAnte.getBordo("").getAltezza * newGruppoAnte.getBordo("").getLarghezza > thisGruppoAnte.getBordo("").getAltezza * thisGruppoAnte.getBordo("").getLarghezza Then
                             thisGruppoAnte = newGruppoAnte
                         End If
                     End If
@@ -457,7 +457,8 @@ Public Class Telaio
     ''' <summary>
     ''' Resolution order is: the linked frame; for a sash frame, its own sash thickness; its own
     ''' thickness; 0 with no parent; the group's input thickness when the parent is an Anta; 0 when
-    ''' the parent has no frame. Otherwise the parent frame's stored value is used.
+    ''' the parent has no frame. Otherwise the parent frame's stored value is used, or its resolved
+    ''' thickness when it has none stored.
     ''' </summary>
     Public Overrides Function getSpessore() As Decimal
         'LO SPESSORE DI UN TELAIO VIENE GESTITO COME Sovrallegno è legato allo spessore delle ante
@@ -480,7 +481,9 @@ Public Class Telaio
             Return 0
         Else
             'Il telaio del serramento torna solo lo spessore nel telaio della cover ritorna lo spessore relativo all'anta
-            Return getParent.getParentTelaio.spessore.Value
+            Dim oSpessoreParent As Decimal? = getParent.getParentTelaio.spessore
+            If oSpessoreParent.HasValue Then Return oSpessoreParent.Value
+            Return getParent.getParentTelaio.getSpessore
         End If
     End Function
     Private Property spessoreAnte As Decimal?
@@ -620,6 +623,8 @@ Public Class Telaio
         ' Only values of 0 or more are written. A negative section or rebate is not saved.
         If sezione IsNot Nothing AndAlso sezione >= 0 Then mc.addMC(getID() & ".SEZIONE=" & sezione.ToString())
         If Not battutaEsternoTelaio Is Nothing AndAlso battutaEsternoTelaio >= 0 Then mc.addMC(getID() & ".BATTUTA_EST_TEL=" & battutaEsternoTelaio.ToString())
+        If spessore IsNot Nothing Then mc.addMC(getID() & ".SPESSORE=" & spessore.ToString())
+        If spessoreAnte IsNot Nothing Then mc.addMC(getID() & ".SPESSORE_ANTE=" & spessoreAnte.ToString())
 
         Dim tipoGiunzioneStr$ = getTipoGiunzioneSTR_FromProperty()
         If Not String.IsNullOrEmpty(tipoGiunzioneStr) Then mc.addMC(getID() & ".TIPO_GIUNZIONE=" & tipoGiunzioneStr)
@@ -673,7 +678,7 @@ manageSubItem:
             mc.addMC(getLuceStratoEsterno.getMacroComandi)
         End If
 
-        If Me.hasCover Then
+        If Me.hasCover AndAlso Not utility.IsNothing(_TelaiettoPerCover) Then
             mc.addMC(getID() & ".addTelaiettoCover(" & _TelaiettoPerCover.getID & ")")
             mc.addMC(_TelaiettoPerCover.getMacroComandi)
         End If

@@ -140,7 +140,9 @@ Public Class GestorePWAppTests
     Public Sub W9_ReadBackScriptRebuildsTheSameProduct()
         GestorePWApp.IstanziaNuovoProdottoDaModello("CAT1", "FIN", "F2")
         GestorePWApp.ApplicaMC_x_Modifica("GA1.SISTEMA_APERTURA=AR")
+        GestorePWApp.ApplicaMC_x_Modifica("TELAIO1.SPESSORE=72")
         Dim script = GestorePWApp.getMacrocomandi()
+        Assert.Contains("TELAIO1.SPESSORE=72", script)
         Dim pimJson = GestorePWApp.GetPIMSerialized()
 
         GestorePWApp.IstanziaProdottoDaMC(script)
