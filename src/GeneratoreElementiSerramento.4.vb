@@ -123,8 +123,9 @@ Partial Public Class GeneratoreElementiSerramento
         ' Hinges are SportoX = 15 deep and ottaLargCer = 70 long. Left-hinged modes put them left
         ' of the reference points and right-hinged modes to the right. The upper hinge grows
         ' toward lower Y and the lower one toward higher Y. Tilt hinges lie along X, 70 long and
-        ' 15 toward lower Y, or toward higher Y for VASR. For example, a left reference point (0, 1000) gives upper corners (0,
-        ' 1000) and (-15, 930). Modes not listed leave all four corners as constructed.
+        ' 15 toward lower Y, or toward higher Y for VASR. For example, a left reference point
+        ' (0, 1000) gives upper corners (0, 1000) and (-15, 930). Modes not listed leave all four
+        ' corners as constructed.
         Select Case modApertura
             Case SerramentoTYPE.TipoApertura.AperturaSX, SerramentoTYPE.TipoApertura.AperturaSX_a_Spingere, SerramentoTYPE.TipoApertura.AperturaDKS, SerramentoTYPE.TipoApertura.AperturaIncernierataSX
                 sopra0 = puntiRifCern(0).GetClone()
