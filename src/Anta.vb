@@ -249,7 +249,6 @@ Public Class Anta
             If mc.getComandoCompleto().StartsWith("ANTA_SX.getLuce1()".ToUpper) Then
                 Dim X As String
                 X = mc.getComandoCompleto()
-                Stop
             End If
             Me.applicaMC(mc)
         Next

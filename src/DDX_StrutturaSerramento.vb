@@ -940,7 +940,7 @@ Public Class DDX_StrutturaSerramento
         'passo abbastanza ottuso ma non può fare altrimenti.
         Private Function trovaPuntoZero() As myPoint
             ' Returns the GEOM origin point closest to (0,0) among the direct children. If no
-            ' child has a GEOM, the list is empty and indexing it throws.
+            ' child has a GEOM, it returns (0,0), so the light's own X and Y are not offset.
             Dim ritorno As New myPoint
             'cerchiamo il bordo che contiene la geometria più vicina al centro ossia 0,0
             Dim lista_puntiOrigine As New List(Of myPoint)
@@ -951,6 +951,7 @@ Public Class DDX_StrutturaSerramento
                 End If
             Next
             lista_puntiOrigine.Sort(AddressOf ComparerAscendente)
+            If lista_puntiOrigine.Count = 0 Then Return ritorno
 
             Return lista_puntiOrigine(0)
         End Function

@@ -359,6 +359,7 @@ iniziaCiclo:
 
         If listaSuddivisione.Count = 1 Then
             listaBordi.Add(bordoPoligono.getClone)
+            If Not IsNothing(listaSuddivisione(0).rifItemSerramento) Then listaSuddivisione(0).rifItemSerramento.setBordoEsternoEdInterno(listaBordi(0))
             suddividiPoligonoInOrizzontale_e_ImpostaBordi_ = listaBordi
             Exit Function
         End If

@@ -580,7 +580,7 @@ Public Class GruppoAnte
 
         For Each codiceNodo As String In SerValoreNodiVerticali.Split(separatore)
 
-            Dim valoreBattuta As Nullable(Of Decimal)
+            Dim valoreBattuta As Nullable(Of Decimal) = Nothing
             Dim nodoV As New GruppoAnte.NodoVerticale
 
             nodoV.CodiceNodo = codiceNodo

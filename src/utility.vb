@@ -255,7 +255,7 @@ Public Class utility
 
             differenza = differenza Mod Math.PI
 
-            If differenza < 0.000001 Then
+            If differenza < 0.000001 OrElse Math.PI - differenza < 0.000001 Then
                 retVal = True
 
             Else
@@ -778,7 +778,7 @@ Public Class utility
         Dim p As Decimal = (a + b + c) / 2
 
         Dim areaAlCuadrado As Decimal = p * (p - a) * (p - b) * (p - c)
-        Dim area As Decimal = Math.Sqrt(areaAlCuadrado)
+        Dim area As Decimal = Math.Sqrt(Math.Max(areaAlCuadrado, 0))
 
         Return area
 

@@ -49,6 +49,11 @@ Public Class DesktopHostTests
 
         Dim nomi = JObject.Parse(Newtonsoft.Json.JsonConvert.SerializeObject(Host(Settings & vbLf & "&LUCE1.PR_NOME=Soggiorno", Frame).GetPIMSerramento(New List(Of String))))
         Assert.Contains("Soggiorno", nomi("PIMElements").SelectMany(Function(e) e("DrawCmds")).Select(Function(d) d.Value(Of String)("Text")))
+
+        ' An empty node code after a named one gets no overlap of its own.
+        Dim nodi As New DataManager_HOST(Settings & vbLf & "&GA1.PR_NODI_V=A;" & vbLf & "#GRP_ANTE.PAR_BATTUTA_NODO_V_A=12")
+        Call New GestoreStrutturaSerramento(nodi).impostaStrutturaSerramento(Pim.Script(OneSash))
+        Assert.Equal("12;0", nodi.getSerValoreSTR("&GA1.PR_BATTUTE_NV"))
     End Sub
 
     <Fact>
@@ -132,6 +137,11 @@ Public Class DesktopHostTests
         Dim anta = parsed.getAnta("ANTA1")
         Assert.Equal({"ANTA1_MONTANTE2"}, anta.listaElementi.Select(Function(e) e.ddxID))
         Assert.Equal("T_MONTANTE2", Assert.Single(anta.listaElementi(0).listaElementi).nomeDaDDX)
+
+        ' A sash's light with no geometry beside it keeps its own position.
+        Dim senzaGeom As New DDX_StrutturaSerramento("#ANTA1:*ANTA1:F:RETTANGOLARE,L:930,H:1330,*LUCE_P:X:70,Y:70,L:790,S_SX:1190,S_DX:1190,")
+        Dim bordo = senzaGeom.getAnta("ANTA1").getBordoInterno(Host(Settings, OneSash).getStrutturaSerramento())
+        Assert.Equal({70D, 70D}, {bordo.getVertice(0).punto.X, bordo.getVertice(0).punto.Y})
     End Sub
 
     <Fact>
@@ -200,6 +210,12 @@ Public Class DesktopHostTests
             "TRAV1.DISTANZA=800", "TRAV1.getLuceSUP().ID=LUCE_SUP", "TRAV1.getLuceINF().ID=LUCE_INF"}).ToArray())
         ddx = Sections(New BridgeDDX_PowerWin_CommandGenerator().getDDXCommands_x_PowerWinAPI(traverso.getStrutturaSerramento(), "POS1", 1).CommandString)
         Assert.StartsWith("FreeRgn=1;MainType=3;Sezione=70;", ddx("TELAIO_MONTANTINO1"))
+    End Sub
+
+    <Fact>
+    Public Sub RoundingKeepsOppositeSidesParallelAndCollinearPointsWithoutArea()
+        Assert.True(utility.isAngoliParalleli_Radianti(0D, utility.getAngoloRettaPassantePerDuePunti_CoordReali(New myPoint(10, 0), New myPoint(0, 0))))
+        Assert.Equal(0D, utility.getAreaTriangolo(New myPoint(0.1D, 0.3D), New myPoint(0.2D, 0.6D), New myPoint(0.7D, 2.1D)))
     End Sub
 
     <Fact>
